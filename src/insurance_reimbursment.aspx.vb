@@ -113,6 +113,7 @@ Public Class Insurance_Reimbursment
                 Dim tempdate As Date = Nothing
                 If Not objGen.ConvertToDate(txtBilldatefrom.Value.Trim, billf_date, "dd/MM/yyyy") Then
                     _grenscript.RunScript(Me, "ShowError('Warning','Please enter valid bill from date ');", False)
+                    Exit Sub
                 Else
                     objGen.ConvertToDate(txtBilldatefrom.Value.Trim, billf_date, "dd/MM/yyyy")
                 End If
@@ -128,6 +129,7 @@ Public Class Insurance_Reimbursment
                 Dim tempdate As Date = Nothing
                 If Not objGen.ConvertToDate(txtBilldateTo.Value.Trim, billt_date, "dd/MM/yyyy") Then
                     _grenscript.RunScript(Me, "ShowError('Warning','Please enter valid bill to date ');", False)
+                    Exit Sub
                 Else
                     objGen.ConvertToDate(txtBilldateTo.Value.Trim, billt_date, "dd/MM/yyyy")
                 End If
@@ -244,6 +246,9 @@ Public Class Insurance_Reimbursment
             _grenscript.RunScript(Me, "$('#SearchListDiv').show();", True)
         Catch ex As Exception
             _grenscript.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
+            grdPatients.DataSource = Nothing
+            grdPatients.DataBind()
+            _grenscript.RunScript(Me, "ShowError('Error','The search failed, please try again');", False)
         Finally
             dtOutpatientvisit.Dispose()
         End Try
