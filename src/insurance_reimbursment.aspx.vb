@@ -77,23 +77,17 @@ Public Class Insurance_Reimbursment
     End Sub
     Private Sub SearchPatient()
 
-        Dim objDataset As New Cylaza.Mediware.CAS.Domain.PatientBLL
         Dim Insbll As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
-        Dim objopadvanceBll As New Cylaza.Mediware.CAS.Domain.OPAdvanceBLL
         Dim pat As New Cylaza.Mediware.CAS.Domain.PatientBLL
         Dim Settingbll As New Cylaza.Mediware.CAS.Domain.SettingsBLL
-        Dim salute As String
         Dim setpageid As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
         Dim strWhere As String = ""
         Dim dtOutpatientvisit As New DataTable
         Dim objGen As New GenFunction
-        Dim dv As DataView
         Try
             setpageid = Settingbll.GetHospitalSettings()
 
             If txtPatientID.Value.Trim.Length > 0 Then
-                Dim strposremovenumber As String
-                Dim patbll As New Cylaza.Mediware.CAS.Domain.PatientBLL
                 txtPatientID.Value = pat.PatientNumberConvert(txtPatientID.Value.Trim)
                 RunScript("$('#txtPatientID').val('" & HttpUtility.JavaScriptStringEncode(txtPatientID.Value) & "')", False)
                 pt_no = txtPatientID.Value.Trim
@@ -110,7 +104,6 @@ Public Class Insurance_Reimbursment
             End If
 
             If txtBilldatefrom.Value.Trim.Length > 0 Then
-                Dim tempdate As Date = Nothing
                 If Not objGen.ConvertToDate(txtBilldatefrom.Value.Trim, billf_date, "dd/MM/yyyy") Then
                     _grenscript.RunScript(Me, "ShowError('Warning','Please enter valid bill from date ');", False)
                     Exit Sub
@@ -126,7 +119,6 @@ Public Class Insurance_Reimbursment
             End If
 
             If txtBilldateTo.Value.Trim.Length > 0 Then
-                Dim tempdate As Date = Nothing
                 If Not objGen.ConvertToDate(txtBilldateTo.Value.Trim, billt_date, "dd/MM/yyyy") Then
                     _grenscript.RunScript(Me, "ShowError('Warning','Please enter valid bill to date ');", False)
                     Exit Sub
@@ -210,7 +202,6 @@ Public Class Insurance_Reimbursment
                 _grenscript.RunScript(Me, "checkselect();", True)
                 Exit Sub
             End If
-            Dim pagesize As Integer = CInt(Val(hidHeight.Value))
             If Val(hidHeight.Value) > 1 Then
                 grdPatients.PageSize = CInt(Val(hidHeight.Value))
             End If
@@ -278,10 +269,6 @@ Public Class Insurance_Reimbursment
             If Not IsPostBack Then
                 _grenscript.RunScript(Me, "$('#imgViewSearch').hide();", True)
                 Dim salutebll As New Cylaza.Mediware.CAS.Domain.SalutationBLL
-                Dim Settingbll As New Cylaza.Mediware.CAS.Domain.SettingsBLL
-                Dim onehistorybll As New Cylaza.Mediware.CAS.Domain.PatientHistoryBLL
-                Dim salutation As String
-                Dim blklsitem As New System.Web.UI.WebControls.ListItem("", "")
                 Dim dt As DataTable
 
 

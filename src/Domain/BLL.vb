@@ -48,12 +48,6 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
     End Class
 
-    Public Class OPAdvanceBLL
-    End Class
-
-    Public Class PatientHistoryBLL
-    End Class
-
     Public Class InsuranceBLL
         ' An empty filter (and insurer "All") filters nothing.
         Private Const BillSql As String = "SELECT b.sl_no, b.bill_no, strftime('%d/%m/%Y', b.bill_date) AS bill_date, b.pt_no, p.pt_name, i.ins_name," &
