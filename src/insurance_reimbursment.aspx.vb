@@ -141,9 +141,7 @@ Public Class Insurance_Reimbursment
             End If
             If txtbillno.Value.Trim.Length > 0 Then
                 bill_no = txtbillno.Value.Trim
-                Dim str As String
-                str = txtbillno.Value.Trim
-                bill_no = str.PadLeft(6, "0"c)
+                bill_no = bill_no.PadLeft(6, "0"c)
                 txtbillno.Value = bill_no
                 strWhere = "a"
             Else
